@@ -62,3 +62,21 @@ Public Class FrmMapaPedidos
         Return tbCampo
     End Function
 End Class
+
+''' <summary>
+''' The date field. Mono's picker gives no Text once the dialog's window is gone, and Cristal2013
+''' reads the Text after the dialog has closed: this one then gives the short date of its Value.
+''' </summary>
+Friend Class DateTimePicker
+    Inherits System.Windows.Forms.DateTimePicker
+
+    Public Overrides Property Text As String
+        Get
+            If IsHandleCreated Then Return MyBase.Text
+            Return Value.ToShortDateString
+        End Get
+        Set(value As String)
+            MyBase.Text = value
+        End Set
+    End Property
+End Class
