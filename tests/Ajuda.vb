@@ -50,12 +50,17 @@ Friend Module Ajuda
     Friend Function FechaMensagem() As Func(Of String)
         Dim sTexto As String = Nothing
         QuandoAbrir(Function(janela)
-                        If janela.GetType.Name <> "MessageBoxForm" Then Return False
-                        sTexto = CStr(janela.GetType.GetField("msgbox_text", Membros).GetValue(janela))
-                        janela.Close()
-                        Return True
+                        sTexto = Mensagem(janela)
+                        Return sTexto IsNot Nothing
                     End Function)
         Return Function() sTexto
+    End Function
+
+    ''' <summary>Closes a message box (Mono's MessageBoxForm) and hands back its text; Nothing for another form.</summary>
+    Private Function Mensagem(janela As Form) As String
+        If janela.GetType.Name <> "MessageBoxForm" Then Return Nothing
+        janela.Close()
+        Return CStr(janela.GetType.GetField("msgbox_text", Membros).GetValue(janela))
     End Function
 
     Friend Sub Clica(janela As Control, sNome As String)
@@ -111,10 +116,8 @@ Friend Module Ajuda
     ''' </summary>
     Sub Main(args As String())
         QuandoAbrir(Function(janela)
-                        If janela.GetType.Name = "MessageBoxForm" Then
-                            Console.WriteLine(janela.GetType.GetField("msgbox_text", Membros).GetValue(janela))
-                            janela.Close()
-                        End If
+                        Dim sTexto As String = Mensagem(janela)
+                        If sTexto IsNot Nothing Then Console.WriteLine(sTexto)
                         Return False
                     End Function)
         If args(0) = "sair" Then
