@@ -52,6 +52,10 @@ Public Class ArranqueTestes
             Assert.Equal({"Compras.rpt", "Vendas.rpt"}, lista.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).OrderBy(Function(s) s))
             Assert.All(lista.Items.Cast(Of ListViewItem), Sub(i) Assert.Equal(0, i.ImageIndex))
             Assert.Equal(1, lista.LargeImageList.Images.Count)
+            ' A folder that is no longer there leaves the list empty.
+            Altera(frm, "sPercurso", Path.Combine(sPasta, "Apagada"))
+            Chama(frm, "Adiciona_Ficheiros")
+            Assert.Empty(lista.Items)
         End Using
     End Sub
 

@@ -58,12 +58,11 @@ Public Class frmMain
         End With
 
         Dim oItm As ListViewItem
-        ' With a blank folder the list stays empty instead of enumerating an invalid path.
-        If sPercurso.Trim <> "" Then
+        ' With a blank or missing folder the list stays empty instead of enumerating an invalid path.
+        If sPercurso.Trim <> "" AndAlso IO.Directory.Exists(sPercurso) Then
             For Each fic As String In IO.Directory.EnumerateFiles(sPercurso)
-                ' This only checks the last three characters of the name, and the check is
-                ' case-sensitive.
-                If Strings.Right(IO.Path.GetFileName(fic), 3) = "rpt" Then
+                ' Files whose extension is .rpt, in any case, are listed.
+                If IO.Path.GetExtension(fic).ToLower = ".rpt" Then
                     oItm = New ListViewItem
                     oItm.Text = IO.Path.GetFileName(fic)
                     oItm.SubItems.Add(IO.Path.GetDirectoryName(fic))
