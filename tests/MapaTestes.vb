@@ -32,6 +32,7 @@ ValorPorDefeito=ANO")
         File.WriteAllText(Path.Combine(sPasta, "Erro.rpt"), "Title=Erro" & vbLf & "Parameter=01Cliente|StringParameter|DiscreteValue|False|Cliente|")
         File.WriteAllText(Path.Combine(sPasta, "Erro.txt"), "[01Cliente]" & vbLf & "ValorPorDefeito=select nome from naoexiste")
         File.WriteAllText(Path.Combine(sPasta, "Quantidades.rpt"), "Title=Quantidades" & vbLf & "Parameter=01Quantidade|NumberParameter|DiscreteValue|False|Quantidade|")
+        File.WriteAllText(Path.Combine(sPasta, "SemTitulo.rpt"), "Parameter=01Quantidade|NumberParameter|DiscreteValue|False|Quantidade|")
         Return sPasta
     End Function
 
@@ -105,6 +106,26 @@ ValorPorDefeito=ANO")
         Assert.Equal({"Abrir Mapa", "Ligar o mapa a base de dados", "Ordenar parametros", "Desenha janela", "Extrair mapa", ""}, passos)
     End Sub
 
+    ''' <summary>Runs the report to the destination chosen in its dialog; saida handles the dialog that the destination opens.</summary>
+    Private Shared Function ExtraiPara(sMapa As String, iDestino As Integer, saida As Func(Of Form, Boolean)) As Boolean
+        QuandoAbrir(Function(janela)
+                        If TypeOf janela IsNot Geral.FrmMapaPedidos Then Return False
+                        Clica(janela, "bt_Destino" & iDestino)
+                        Return True
+                    End Function)
+        QuandoAbrir(saida)
+        ExtraiPara = NovoCristal(sMapa).ExtraiMapa()
+        Verifica()
+    End Function
+
+    ''' <summary>In the print dialog, sets the copies and clicks the button given.</summary>
+    Private Shared Function Imprime(janela As Form, iCopias As Integer, sBotao As String) As Boolean
+        If janela.Text <> "Print" Then Return False
+        janela.Controls.OfType(Of GroupBox).SelectMany(Function(g) g.Controls.OfType(Of NumericUpDown)).Single.Value = iCopias
+        janela.Controls.OfType(Of Button).First(Function(b) b.Text = sBotao).PerformClick()
+        Return True
+    End Function
+
     <Fact>
     Public Sub CadaDestinoDaASuaSaida()
         Dim sPasta As String = PastaDeMapas()
@@ -113,28 +134,23 @@ ValorPorDefeito=ANO")
         Dim consola As TextWriter = Console.Out
         Console.SetOut(impressora)
         Try
-            For iDestino As Integer = 2 To 5
-                Dim sBotao As String = "bt_Destino" & iDestino
-                QuandoAbrir(Function(janela)
-                                If TypeOf janela IsNot Geral.FrmMapaPedidos Then Return False
-                                Clica(janela, sBotao)
-                                Return True
-                            End Function)
-                QuandoAbrir(Function(janela)
-                                If janela.Text = "Print" Then janela.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick() : Return True
-                                Return GuardaEm(janela, sSaidas)
-                            End Function)
-                Assert.True(NovoCristal(sPasta & "\Vendas.rpt").ExtraiMapa())
-                Verifica()
+            Assert.False(ExtraiPara(sPasta & "\Vendas.rpt", 2, Function(janela) Imprime(janela, 1, "Cancel")))
+            Assert.Equal("", impressora.ToString)
+            Assert.True(ExtraiPara(sPasta & "\Vendas.rpt", 2, Function(janela) Imprime(janela, 2, "OK")))
+            For iDestino As Integer = 3 To 5
+                Assert.True(ExtraiPara(sPasta & "\Vendas.rpt", iDestino, Function(janela) GuardaEm(janela, sSaidas)))
             Next
+            ' A report without a title is offered under the extension alone.
+            Assert.True(ExtraiPara(sPasta & "\SemTitulo.rpt", 4, Function(janela) GuardaEm(janela, sSaidas)))
         Finally
             Console.SetOut(consola)
         End Try
-        Assert.Contains("[", impressora.ToString)
-        Assert.Contains("03Cliente: Ana", impressora.ToString)
+        Assert.StartsWith("[", impressora.ToString)
+        Assert.Equal(2, Text.RegularExpressions.Regex.Matches(impressora.ToString, "03Cliente: Ana").Count)
         For Each sNome As String In {"Vendas.pdf", "Vendas.xlsx", "Vendas.docx"}
             Assert.Contains("03Cliente: Ana", File.ReadAllText(Path.Combine(sSaidas, sNome)))
         Next
+        Assert.Contains("01Quantidade: ", File.ReadAllText(Path.Combine(sSaidas, ".xlsx")))
     End Sub
 
     <Fact>

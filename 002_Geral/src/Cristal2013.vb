@@ -62,7 +62,7 @@ Public Class Cristal2013
             myNomeMapa = value
             ' The side file shares the report's name with .txt in place of .rpt; for example,
             ' Vendas.rpt uses Vendas.txt.
-            myNomeParametros = Replace(myNomeMapa, ".rpt", ".txt")
+            myNomeParametros = Replace(myNomeMapa, ".rpt", ".txt", , , CompareMethod.Text)
         End Set
     End Property
     '*********************************************************************************  
@@ -382,7 +382,7 @@ Public Class Cristal2013
     ''' </summary>
     Private Function ConstroiJanela() As Boolean
         Dim Janela As New FrmMapaPedidos
-        Janela.Text = myMapa.SummaryInfo.ReportTitle.ToString
+        Janela.Text = myMapa.SummaryInfo.ReportTitle
         Janela.Conection = myconection
         Dim ParameteroString As String
         Dim ParameterData As Date = Now.Date
@@ -490,7 +490,7 @@ Public Class Cristal2013
         ' and the run stops with False before any parameter value is set.
         Janela.saida = -1
         Janela.ShowDialog()
-        If Janela.saida = -1 Then Return False
+        If Janela.saida = -1 Then Janela.Dispose() : Return False
 
 
         ' *****   #######################
@@ -601,6 +601,7 @@ Public Class Cristal2013
         ' The destination chosen in the dialog replaces whatever was set through Destino, so
         ' ExtraiMapa branches on the dialog's choice.
         myDestino = Janela.saida
+        Janela.Dispose()
         Janela = Nothing
         Return True
     End Function
@@ -692,11 +693,11 @@ Public Class Cristal2013
 
             sfd.AddExtension = True
             sfd.DefaultExt = ".xlsx"
-            sfd.Filter = "Ficheiro Excel|.xlxs"
+            sfd.Filter = "Ficheiro Excel|*.xlsx"
             sfd.FilterIndex = 0
             sfd.RestoreDirectory = True
             ' The suggested file name is the report title plus the extension.
-            sfd.FileName = myMapa.SummaryInfo.ReportTitle.ToString + ".xlsx"
+            sfd.FileName = myMapa.SummaryInfo.ReportTitle & ".xlsx"
             If sfd.ShowDialog = System.Windows.Forms.DialogResult.OK Then
 
                 myMapa.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.ExcelWorkbook, sfd.FileName)
@@ -707,6 +708,7 @@ Public Class Cristal2013
             End If
             Return False
         Catch ex As Exception
+            MsgBox("Erro ao exportar o mapa !" & vbCrLf & ex.Message.ToString, vbCritical, "Erro")
             Return False
         End Try
     End Function
@@ -720,10 +722,10 @@ Public Class Cristal2013
 
             sfd.AddExtension = True
             sfd.DefaultExt = ".PDF"
-            sfd.Filter = "Ficheiro PDF|.PDF"
+            sfd.Filter = "Ficheiro PDF|*.PDF"
             sfd.FilterIndex = 0
             sfd.RestoreDirectory = True
-            sfd.FileName = myMapa.SummaryInfo.ReportTitle.ToString + ".pdf"
+            sfd.FileName = myMapa.SummaryInfo.ReportTitle & ".pdf"
 
             If sfd.ShowDialog = System.Windows.Forms.DialogResult.OK Then
 
@@ -740,11 +742,10 @@ Public Class Cristal2013
     Private Function To_Printer() As Boolean
         Try
             Dim Janela As New PrintDialog
-            Janela.ShowDialog()
-            Dim myPrinterSettings As New System.Drawing.Printing.PrinterSettings
+            If Janela.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return False
+            ' The report is printed with the dialog's own settings: the printer and copies chosen.
+            Dim myPrinterSettings As System.Drawing.Printing.PrinterSettings = Janela.PrinterSettings
             Dim myPageSettings As New System.Drawing.Printing.PageSettings
-            ' The printer chosen in the dialog is copied into new settings before printing.
-            myPrinterSettings.PrinterName = Janela.PrinterSettings.PrinterName
             myPageSettings.PrinterSettings = Janela.PrinterSettings
             myMapa.PrintToPrinter(myPrinterSettings, myPageSettings, False)
             myMapa.Close()
@@ -760,10 +761,10 @@ Public Class Cristal2013
 
             sfd.AddExtension = True
             sfd.DefaultExt = ".docx"
-            sfd.Filter = "Ficheiro Word|.docx"
+            sfd.Filter = "Ficheiro Word|*.docx"
             sfd.FilterIndex = 0
             sfd.RestoreDirectory = True
-            sfd.FileName = myMapa.SummaryInfo.ReportTitle.ToString + ".docx"
+            sfd.FileName = myMapa.SummaryInfo.ReportTitle & ".docx"
             If sfd.ShowDialog = System.Windows.Forms.DialogResult.OK Then
 
                 myMapa.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.WordForWindows, sfd.FileName)

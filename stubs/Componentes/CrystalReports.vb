@@ -10,9 +10,9 @@
 ' prompting is DiscreteValue or RangeValue, multiple is True or False. Every report and
 ' subreport has one data source connection.
 '
-' The rendering, written by ExportToDisk for every format, printed by PrintToPrinter and shown
-' by the viewer, holds the title, the server and database connected to, and each parameter
-' with its current values.
+' The rendering, written by ExportToDisk for every format, printed by PrintToPrinter once a
+' copy and shown by the viewer, holds the title, the server and database connected to, and
+' each parameter with its current values.
 Imports System.Collections.ObjectModel
 Imports System.Drawing.Printing
 Imports System.IO
@@ -69,8 +69,10 @@ Namespace CrystalDecisions.CrystalReports.Engine
         End Sub
 
         Public Sub PrintToPrinter(printerSettings As PrinterSettings, pageSettings As PageSettings, collated As Boolean)
-            Console.WriteLine("[" & printerSettings.PrinterName & "]")
-            Console.WriteLine(ToString())
+            For iCopia As Integer = 1 To printerSettings.Copies
+                Console.WriteLine("[" & printerSettings.PrinterName & "]")
+                Console.WriteLine(ToString())
+            Next
         End Sub
 
         Public Sub Close()
