@@ -330,11 +330,11 @@ Public Class Cristal2013
                 ' column of the first row is the default; an empty result gives "".
                 Case Else
                     'Esta opção vai procurar a informação pretendida à base de dados via sql
-                    Dim vMostraTemp As New AcessoDados
-                    vMostraTemp.ConectionString = myconection
+                    Dim oDados As New AcessoDados
+                    oDados.ConectionString = myconection
                     ' A failing query or a value that cannot become a String (such as a database
                     ' null) ends in the Catch: it shows a message and returns "".
-                    Dim ListaValores As DataTable = vMostraTemp.DataTable_Get(sValor)
+                    Dim ListaValores As DataTable = oDados.DataTable_Get(sValor)
                     If ListaValores.Rows.Count = 0 Then
                         Return ""
                     Else
@@ -354,26 +354,26 @@ Public Class Cristal2013
     ''' <returns></returns>
     Private Function ListaDeValoresPorDefeito(ByVal sValor As String, ByVal sParametroLivre As String) As List(Of String)
 
-        Dim vMostraTemp As New AcessoDados
-        vMostraTemp.ConectionString = myconection
+        Dim oDados As New AcessoDados
+        oDados.ConectionString = myconection
         ' @PL@ in the list query is replaced by the free parameter, with single quotes doubled so
         ' it stays one SQL string literal. For example, a'b becomes a''b.
         If InStr(sValor, "@PL@") > 0 Then
             sValor = Replace(sValor, "@PL@", Replace(sParametroLivre, "'", "''"))
         End If
         Dim ListaValores As DataTable
-        Dim j As New List(Of String)
+        Dim ListaVal As New List(Of String)
         Try
-            ListaValores = vMostraTemp.DataTable_Get(sValor)
+            ListaValores = oDados.DataTable_Get(sValor)
             For Each linha As DataRow In ListaValores.Rows
-                j.Add(linha.Item(0).ToString)
+                ListaVal.Add(linha.Item(0).ToString)
             Next
-            vMostraTemp = Nothing
+            oDados = Nothing
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
-            Return j
+            Return ListaVal
         End Try
-        Return j
+        Return ListaVal
     End Function
     ''' <summary>
     ''' First pass builds one input control per parameter in sorted order, using defaults from the
@@ -384,7 +384,7 @@ Public Class Cristal2013
         Dim Janela As New FrmMapaPedidos
         Janela.Text = myMapa.SummaryInfo.ReportTitle
         Janela.Conection = myconection
-        Dim ParameteroString As String
+        Dim ParameterString As String
         Dim ParameterData As Date = Now.Date
         Dim ParameterData1 As Date = Now.Date
         Dim cValorPorDefeito As String = String.Empty
@@ -496,11 +496,11 @@ Public Class Cristal2013
         ' *****   #######################
         ' ***** Introduz mapas no macro
         ' *****   #######################
-        Dim vlevel As String
+        Dim ParameterString1 As String
 
         For Each parameterField In myMapa.ParameterFields
-            ParameteroString = ""
-            vlevel = ""
+            ParameterString = ""
+            ParameterString1 = ""
       #Region "escolhe valores do mapa"
             Select Case parameterField.ParameterValueType
                 Case CrystalDecisions.Shared.ParameterValueKind.NumberParameter
@@ -514,17 +514,17 @@ Public Class Cristal2013
                         End If
                     Else
                         ' The value comes from the TextBox named "tb_" plus the parameter name. If
-                        ' there is none, ParameteroString keeps the "" set at the start of this
+                        ' there is none, ParameterString keeps the "" set at the start of this
                         ' pass.
-                        For Each cMorve As Object In Janela.Controls
-                            If TypeName(cMorve) = "TextBox" Then
-                                If cMorve.Name = "tb_" + parameterField.Name Then
-                                    ParameteroString = cMorve.text
+                        For Each oControlo As Object In Janela.Controls
+                            If TypeName(oControlo) = "TextBox" Then
+                                If oControlo.Name = "tb_" + parameterField.Name Then
+                                    ParameterString = oControlo.text
                                     Exit For
                                 End If
                             End If
                         Next
-                        parameterField.CurrentValues.AddValue(ParameteroString)
+                        parameterField.CurrentValues.AddValue(ParameterString)
                     End If
                 Case CrystalDecisions.Shared.ParameterValueKind.CurrencyParameter
                     parameterField.CurrentValues.AddValue(2)
@@ -533,10 +533,10 @@ Public Class Cristal2013
                 Case CrystalDecisions.Shared.ParameterValueKind.DateParameter
                     ' ParameterData is not reset per parameter. If no "dt_" picker is found, the
                     ' previous date parameter's value is used, or today for the first one.
-                    For Each cMorve As Object In Janela.Controls
-                        If TypeName(cMorve) = "DateTimePicker" Then
-                            If cMorve.Name = "dt_" + parameterField.Name Then
-                                ParameterData = CDate(cMorve.text)
+                    For Each oControlo As Object In Janela.Controls
+                        If TypeName(oControlo) = "DateTimePicker" Then
+                            If oControlo.Name = "dt_" + parameterField.Name Then
+                                ParameterData = CDate(oControlo.text)
                                 Exit For
                             End If
                         End If
@@ -545,25 +545,25 @@ Public Class Cristal2013
                 Case CrystalDecisions.Shared.ParameterValueKind.StringParameter
                     If parameterField.PromptingType = CrystalDecisions.[Shared].DiscreteOrRangeKind.RangeValue Then
                         If Not parameterField.EnableAllowMultipleValue Then
-                            For Each cMorve As Object In Janela.Controls
-                                If TypeName(cMorve) = "TextBox" Then
-                                    If cMorve.Name = "tb_" + parameterField.Name Then
-                                        ParameteroString = CStr(cMorve.text)
+                            For Each oControlo As Object In Janela.Controls
+                                If TypeName(oControlo) = "TextBox" Then
+                                    If oControlo.Name = "tb_" + parameterField.Name Then
+                                        ParameterString = CStr(oControlo.text)
                                         Exit For
                                     End If
                                 End If
                             Next
-                            For Each cMorve As Object In Janela.Controls
-                                If TypeName(cMorve) = "TextBox" Then
+                            For Each oControlo As Object In Janela.Controls
+                                If TypeName(oControlo) = "TextBox" Then
                                     ' The range's upper bound is read from a second TextBox with
                                     ' the suffix "_1"; both bounds are inclusive.
-                                    If cMorve.Name = "tb_" + parameterField.Name + "_1" Then
-                                        vlevel = CStr(cMorve.text)
+                                    If oControlo.Name = "tb_" + parameterField.Name + "_1" Then
+                                        ParameterString1 = CStr(oControlo.text)
                                         Exit For
                                     End If
                                 End If
                             Next
-                            parameterField.CurrentValues.AddRange(ParameteroString, vlevel, CrystalDecisions.[Shared].RangeBoundType.BoundInclusive, CrystalDecisions.[Shared].RangeBoundType.BoundInclusive)
+                            parameterField.CurrentValues.AddRange(ParameterString, ParameterString1, CrystalDecisions.[Shared].RangeBoundType.BoundInclusive, CrystalDecisions.[Shared].RangeBoundType.BoundInclusive)
                         End If
                     Else
                         ' Multi-value discrete string parameters get no field in the dialog and
@@ -573,20 +573,20 @@ Public Class Cristal2013
                             parameterField.CurrentValues.AddValue(2)
                             parameterField.CurrentValues.AddValue(3)
                         Else
-                            For Each cMorve As Object In Janela.Controls
-                                If TypeName(cMorve) = "TextBox" Then
-                                    If cMorve.Name = "tb_" + parameterField.Name Then
-                                        ParameteroString = CStr(cMorve.text)
+                            For Each oControlo As Object In Janela.Controls
+                                If TypeName(oControlo) = "TextBox" Then
+                                    If oControlo.Name = "tb_" + parameterField.Name Then
+                                        ParameterString = CStr(oControlo.text)
                                         Exit For
                                     End If
-                                ElseIf TypeName(cMorve) = "ComboBox" Then
-                                    If cMorve.Name = "tb_" + parameterField.Name Then
-                                        ParameteroString = CStr(cMorve.text)
+                                ElseIf TypeName(oControlo) = "ComboBox" Then
+                                    If oControlo.Name = "tb_" + parameterField.Name Then
+                                        ParameterString = CStr(oControlo.text)
                                         Exit For
                                     End If
                                 End If
                             Next
-                            parameterField.CurrentValues.AddValue(ParameteroString)
+                            parameterField.CurrentValues.AddValue(ParameterString)
                         End If
                     End If
                 Case CrystalDecisions.Shared.ParameterValueKind.DateTimeParameter
@@ -667,18 +667,18 @@ Public Class Cristal2013
     End Sub
     Private Function To_Ecran() As Boolean
 
-        Dim subj As New FrmVisu
-        subj.WindowState = FormWindowState.Normal
+        Dim Janela As New FrmVisu
+        Janela.WindowState = FormWindowState.Normal
         Try
             ' The viewer is shown modeless, so True means it opened, not that the user closed it.
             ' The report is left open because the viewer still reads it.
-            subj.Cristal.ReportSource = myMapa
+            Janela.Cristal.ReportSource = myMapa
             If myMapa.SummaryInfo.ReportTitle Is Nothing Then
-                subj.Text = ""
+                Janela.Text = ""
             Else
-                subj.Text = myMapa.SummaryInfo.ReportTitle.ToString
+                Janela.Text = myMapa.SummaryInfo.ReportTitle.ToString
             End If
-            subj.Show()
+            Janela.Show()
         Catch ex As Exception
             MsgBox("Erro ao visualizar o mapa !" & vbCrLf & ex.Message.ToString, vbCritical)
             Return False
