@@ -28,9 +28,8 @@ Public Class frmMain
         ' The settings file sits in the shared Public folder and is named after the product. It is
         ' created when missing so the reads below have a file.
         sPercursoDoFicheiro = Environment.GetEnvironmentVariable("PUBLIC") & "\LORVENO\" & Application.ProductName & ".isi"
-        If Not IO.File.Exists(sPercursoDoFicheiro.ToString) Then
-            Dim obdCria As New Geral.Base
-            obdCria.Ligacaodados_Criar(sPercursoDoFicheiro.ToString)
+        If Not IO.File.Exists(sPercursoDoFicheiro) Then
+            oBase.Ligacaodados_Criar(sPercursoDoFicheiro)
         End If
 
 
