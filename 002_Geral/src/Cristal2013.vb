@@ -235,7 +235,7 @@ Public Class Cristal2013
                 Return False
             End If
         Catch ex As Exception
-            RaiseEvent Mapa_Progresso(ex.Message.ToString)
+            RaiseEvent Mapa_Progresso(ex.Message)
             RaiseEvent Mapa_Termina(False)
             Return False
         End Try
@@ -302,7 +302,7 @@ Public Class Cristal2013
                 End Select
             Next
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
         Return True
     End Function
@@ -342,7 +342,7 @@ Public Class Cristal2013
                     End If
             End Select
         Catch ex As Exception
-            MsgBox(ex.Message.ToString & vbNewLine & "Função: CalculaValorPorDefeito")
+            MsgBox(ex.Message & vbNewLine & "Função: CalculaValorPorDefeito")
             Return ""
         End Try
     End Function
@@ -370,7 +370,7 @@ Public Class Cristal2013
             Next
             oDados = Nothing
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
             Return ListaVal
         End Try
         Return ListaVal
@@ -386,7 +386,6 @@ Public Class Cristal2013
         Janela.Conection = myconection
         Dim ParameterString As String
         Dim ParameterData As Date = Now.Date
-        Dim ParameterData1 As Date = Now.Date
         Dim cValorPorDefeito As String = String.Empty
         Dim cValorPorDefeitoR As String = String.Empty
         ' *****   #######################################
@@ -403,7 +402,6 @@ Public Class Cristal2013
         ' ValorPorDefeito, ValorPorDefeito1, Lista and Lista1.
         cls.FicheiroIni = myPercursoMapa & myNomeParametros
         Dim j As Integer = 0
-        Dim cPassouNoIf As String = String.Empty
         For j = 0 To myParametros.Count - 1
             parameterField = myMapa.ParameterFields.Find(myParametros(j), "")
             ' The first two characters of each parameter name must be digits: they are parsed as
@@ -422,7 +420,7 @@ Public Class Cristal2013
                             cValorPorDefeitoR = CalculaValorPorDefeito(cls.Ler(parameterField.Name, "ValorPorDefeito1"))
                             cValorPorDefeitoL = cls.Ler(parameterField.Name, "Lista")
                             cValorPorDefeitoL1 = cls.Ler(parameterField.Name, "Lista1")
-                            Janela.CriarCampos(myParametros(j), parameterField.PromptText.ToString, FrmMapaPedidos.TipoCampo.tx_TextBoxRange, cValorPorDefeito, cValorPorDefeitoR, cValorPorDefeitoL, cValorPorDefeitoL1)
+                            Janela.CriarCampos(myParametros(j), parameterField.PromptText, FrmMapaPedidos.TipoCampo.tx_TextBoxRange, cValorPorDefeito, cValorPorDefeitoR, cValorPorDefeitoL, cValorPorDefeitoL1)
                         End If
                     Else
                         If parameterField.EnableAllowMultipleValue Then
@@ -439,20 +437,20 @@ Public Class Cristal2013
                                 ' With no "Lista" query in the side file, the combo lists the
                                 ' report's own default values. Otherwise the query result is used,
                                 ' with the free parameter selected by the name prefix.
-                                If cValorPorDefeitoL.ToString = "" Then
+                                If cValorPorDefeitoL = "" Then
                                     For Each k As CrystalDecisions.Shared.ParameterDiscreteValue In parameterField.DefaultValues
                                         ListaVal.Add(k.Value)
                                     Next
                                 Else
                                     ListaVal = ListaDeValoresPorDefeito(cValorPorDefeitoL, ParametrosLIvres.Item(iNumeroParametroLivre).ToString)
                                 End If
-                                Janela.CriarLabel(myParametros(j), parameterField.PromptText.ToString, 0)
-                                Janela.CriarCombo(myParametros(j), parameterField.PromptText.ToString, ListaVal)
+                                Janela.CriarLabel(myParametros(j), parameterField.PromptText, 0)
+                                Janela.CriarCombo(myParametros(j), parameterField.PromptText, ListaVal)
                                 ListaVal = Nothing
                             Else
                                 cValorPorDefeito = CalculaValorPorDefeito(cls.Ler(parameterField.Name, "ValorPorDefeito"))
                                 cValorPorDefeitoL = cls.Ler(parameterField.Name, "Lista")
-                                Janela.CriarCampos(myParametros(j), parameterField.PromptText.ToString, FrmMapaPedidos.TipoCampo.tx_TextBox, cValorPorDefeito, "", cValorPorDefeitoL, "")
+                                Janela.CriarCampos(myParametros(j), parameterField.PromptText, FrmMapaPedidos.TipoCampo.tx_TextBox, cValorPorDefeito, "", cValorPorDefeitoL, "")
                             End If
 
                         End If
@@ -462,13 +460,13 @@ Public Class Cristal2013
       #Region "Data"
                 Case CrystalDecisions.Shared.ParameterValueKind.DateParameter
                     cValorPorDefeito = CalculaValorPorDefeito(cls.Ler(parameterField.Name, "ValorPorDefeito"))
-                    Janela.CriarCampos(myParametros(j), parameterField.PromptText.ToString, FrmMapaPedidos.TipoCampo.Data, cValorPorDefeito, "", "", "")
+                    Janela.CriarCampos(myParametros(j), parameterField.PromptText, FrmMapaPedidos.TipoCampo.Data, cValorPorDefeito, "", "", "")
       #End Region
       #Region "Numero"
                 Case CrystalDecisions.Shared.ParameterValueKind.NumberParameter
                     cValorPorDefeito = CalculaValorPorDefeito(cls.Ler(parameterField.Name, "ValorPorDefeito"))
                     cValorPorDefeitoL = cls.Ler(parameterField.Name, "Lista")
-                    Janela.CriarCampos(myParametros(j), parameterField.PromptText.ToString, FrmMapaPedidos.TipoCampo.tx_TextBox, cValorPorDefeito, "", cValorPorDefeitoL, "")
+                    Janela.CriarCampos(myParametros(j), parameterField.PromptText, FrmMapaPedidos.TipoCampo.tx_TextBox, cValorPorDefeito, "", cValorPorDefeitoL, "")
       #End Region
             End Select
 
@@ -548,7 +546,7 @@ Public Class Cristal2013
                             For Each oControlo As Object In Janela.Controls
                                 If TypeName(oControlo) = "TextBox" Then
                                     If oControlo.Name = "tb_" + parameterField.Name Then
-                                        ParameterString = CStr(oControlo.text)
+                                        ParameterString = oControlo.text
                                         Exit For
                                     End If
                                 End If
@@ -558,7 +556,7 @@ Public Class Cristal2013
                                     ' The range's upper bound is read from a second TextBox with
                                     ' the suffix "_1"; both bounds are inclusive.
                                     If oControlo.Name = "tb_" + parameterField.Name + "_1" Then
-                                        ParameterString1 = CStr(oControlo.text)
+                                        ParameterString1 = oControlo.text
                                         Exit For
                                     End If
                                 End If
@@ -576,12 +574,12 @@ Public Class Cristal2013
                             For Each oControlo As Object In Janela.Controls
                                 If TypeName(oControlo) = "TextBox" Then
                                     If oControlo.Name = "tb_" + parameterField.Name Then
-                                        ParameterString = CStr(oControlo.text)
+                                        ParameterString = oControlo.text
                                         Exit For
                                     End If
                                 ElseIf TypeName(oControlo) = "ComboBox" Then
                                     If oControlo.Name = "tb_" + parameterField.Name Then
-                                        ParameterString = CStr(oControlo.text)
+                                        ParameterString = oControlo.text
                                         Exit For
                                     End If
                                 End If
@@ -645,7 +643,7 @@ Public Class Cristal2013
                 Next
                 Return True
             Catch ex As Exception
-                MsgBox("Não foi possivel ligar o mapa a base de dados !" & vbCrLf & ex.Message.ToString, vbCritical, "Erro")
+                MsgBox("Não foi possivel ligar o mapa a base de dados !" & vbCrLf & ex.Message, vbCritical, "Erro")
                 Return False
             End Try
         End If
@@ -657,7 +655,7 @@ Public Class Cristal2013
         ReDim myParametros(myMapa.ParameterFields.Count - 1)
         Dim parameterField As CrystalDecisions.Shared.ParameterField
         For Each parameterField In myMapa.ParameterFields
-            myParametros(iNumParametros) = parameterField.Name.ToString
+            myParametros(iNumParametros) = parameterField.Name
             iNumParametros += 1
         Next
         ' The names are sorted as strings, and this order sets the order of the fields in the
@@ -676,11 +674,11 @@ Public Class Cristal2013
             If myMapa.SummaryInfo.ReportTitle Is Nothing Then
                 Janela.Text = ""
             Else
-                Janela.Text = myMapa.SummaryInfo.ReportTitle.ToString
+                Janela.Text = myMapa.SummaryInfo.ReportTitle
             End If
             Janela.Show()
         Catch ex As Exception
-            MsgBox("Erro ao visualizar o mapa !" & vbCrLf & ex.Message.ToString, vbCritical)
+            MsgBox("Erro ao visualizar o mapa !" & vbCrLf & ex.Message, vbCritical)
             Return False
         End Try
         Return True
@@ -708,15 +706,11 @@ Public Class Cristal2013
             End If
             Return False
         Catch ex As Exception
-            MsgBox("Erro ao exportar o mapa !" & vbCrLf & ex.Message.ToString, vbCritical, "Erro")
+            MsgBox("Erro ao exportar o mapa !" & vbCrLf & ex.Message, vbCritical, "Erro")
             Return False
         End Try
     End Function
     Private Function To_PDF() As Boolean
-        Dim myExportOptions As New CrystalDecisions.Shared.ExportOptions
-
-        Dim myExcelFormatOptions As New CrystalDecisions.Shared.PdfRtfWordFormatOptions
-        Dim myDiskFileDestinationOptions As New CrystalDecisions.Shared.DiskFileDestinationOptions
         Try
             Dim sfd As New SaveFileDialog
 
@@ -735,7 +729,7 @@ Public Class Cristal2013
             End If
             Return False
         Catch ex As Exception
-            MsgBox("Erro ao exportar o mapa !" & vbCrLf & ex.Message.ToString, vbCritical, "Erro")
+            MsgBox("Erro ao exportar o mapa !" & vbCrLf & ex.Message, vbCritical, "Erro")
             Return False
         End Try
     End Function
@@ -751,7 +745,7 @@ Public Class Cristal2013
             myMapa.Close()
             Return True
         Catch ex As Exception
-            MsgBox("Erro ao imprimir o mapa !" & vbCrLf & ex.Message.ToString, vbCritical)
+            MsgBox("Erro ao imprimir o mapa !" & vbCrLf & ex.Message, vbCritical)
             Return False
         End Try
     End Function
@@ -773,7 +767,7 @@ Public Class Cristal2013
             End If
             Return False
         Catch ex As Exception
-            MsgBox("Erro ao exportar o mapa !" & vbCrLf & ex.Message.ToString, vbCritical)
+            MsgBox("Erro ao exportar o mapa !" & vbCrLf & ex.Message, vbCritical)
             Return False
         End Try
     End Function
@@ -857,7 +851,7 @@ Public Class Cristal2013
             End If
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString, vbCritical, "Rotina ExecutaMapa")
+            MsgBox(ex.Message, vbCritical, "Rotina ExecutaMapa")
             Return False
         End Try
     End Function

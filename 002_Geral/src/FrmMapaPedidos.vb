@@ -56,7 +56,7 @@ Public Class FrmMapaPedidos
                 tbCampo.AutoCompleteSource = AutoCompleteSource.CustomSource
                 tbCampo.AutoCompleteMode = AutoCompleteMode.SuggestAppend
             Catch ex As Exception
-                MsgBox(ex.Message.ToString)
+                MsgBox(ex.Message)
             End Try
         End If
         Return tbCampo

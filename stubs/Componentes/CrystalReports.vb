@@ -195,15 +195,6 @@ Namespace CrystalDecisions.Shared
         End Sub
     End Class
 
-    Public Class ExportOptions
-    End Class
-
-    Public Class PdfRtfWordFormatOptions
-    End Class
-
-    Public Class DiskFileDestinationOptions
-    End Class
-
 End Namespace
 
 Namespace CrystalDecisions.Windows.Forms
